@@ -74,7 +74,7 @@ Public Partial Class MainForm
         VersionLabel.Text = publicVars.STSversion
         'work out whats this program's location
         publicVars._thisProgramLocation = publicVars._thisProgramName
-        Do Until Mid(publicVars._thisProgramLocation, publicVars._thisProgramLocation.Length, 1) = "\"
+        Do Until Mid(publicVars._thisProgramLocation, publicVars._thisProgramLocation.Length, 1) = IO.Path.DirectorySeparatorChar
             publicVars._thisProgramLocation = Mid(publicVars._thisProgramLocation, 1, publicVars._thisProgramLocation.Length - 1)
         Loop
         publicVars._configFile = publicVars._thisProgramLocation & "STSconfig.xml"
@@ -1149,6 +1149,8 @@ Public Partial Class MainForm
                     _dpcount = 0
                     ReDim _dpi(2, 50)
                     _dpicount = 0
+                    _stopProcessing = False
+                    _freeviewProcessed = False
                     ConfigButton.Enabled = True
                     StartNowButton.Enabled = True
 

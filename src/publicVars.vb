@@ -179,12 +179,14 @@ Module publicVars
 
             Dim myWebRequest As System.Net.WebRequest
             Dim myWebResponse As System.Net.WebResponse = Nothing
+            Dim fileOut As StreamWriter = Nothing
 
             Try
 
                 If System.IO.File.Exists(fileName) Then System.IO.File.Delete(fileName)
 
-                FileOpen(1, fileName, OpenMode.Output)
+                ' Written with the encoding the response is read with below, so each byte comes back as it was.
+                fileOut = New StreamWriter(fileName, False, System.Text.Encoding.GetEncoding(1252))
 
                 Dim myResponseStream As Stream
 
@@ -207,8 +209,7 @@ Module publicVars
                     For k = 0 To Microsoft.VisualBasic.Len(oneLine2) - 1
                         TMP = TMP & b(k)
                     Next
-                    ' Print adds no line break, so the chunks are written back to back.
-                    Print(1, TMP)
+                    fileOut.Write(TMP)
 
                     bytesRead = myStreamReader.Read(b, 0, 1024)
                 End While
@@ -221,8 +222,8 @@ Module publicVars
                 End If
             End Try
 
-            ' Runs after failures too, so file 1 is closed and a partial file may remain.
-            FileClose(1)
+            ' Runs after failures too, so the file is closed and a partial file may remain.
+            If fileOut IsNot Nothing Then fileOut.Close()
 
             FInfo = New FileInfo(fileName)
 
