@@ -106,36 +106,30 @@ Module StandInSite
         Return page.ToString()
     End Function
 
-    ' The XCN feed: the channel ids, then each channel's programmes for today and the six days after.
+    ' The XCN feed: the channel ids, then the programmes.
     Function xcn() As String
-        Dim page As New StringBuilder("<?xml version=""1.0"" encoding=""UTF-8""?>" & vbLf & "<tv>" & vbLf)
-        For Each channel As XmlElement In listings.SelectNodes("/listings/channel")
-            page.Append("  <channel id=""" & channel.GetAttribute("xcn") & """>" & vbLf & "    <display-name>" & channel.GetAttribute("tcl") & "</display-name>" & vbLf & "  </channel>" & vbLf)
-        Next
-        For Each channel As XmlElement In listings.SelectNodes("/listings/channel")
-            For d As Integer = 0 To 6
-                For Each programme As XmlElement In channel.SelectNodes("programme")
-                    Dim slot As Date() = times(Date.Today.AddDays(d), programme)
-                    page.Append("  <programme channel=""" & channel.GetAttribute("xcn") & """ start=""" & slot(0).ToString("yyyyMMddHHmmss") & " +1300"" stop=""" & slot(1).ToString("yyyyMMddHHmmss") & " +1300"">" & vbLf)
-                    page.Append("    <title>" & programme.GetAttribute("title") & "</title>" & vbLf & "    <desc>" & programme.GetAttribute("desc") & "</desc>" & vbLf & "  </programme>" & vbLf)
-                Next
-            Next
-        Next
-        Return page.Append("</tv>" & vbLf).ToString()
+        Return guide(Function(channel) "  <channel id=""" & channel.GetAttribute("xcn") & """>" & vbLf & "    <display-name>" & channel.GetAttribute("tcl") & "</display-name>" & vbLf & "  </channel>" & vbLf,
+                     Function(channel, programme, slot) "  <programme channel=""" & channel.GetAttribute("xcn") & """ start=""" & slot(0).ToString("yyyyMMddHHmmss") & " +1300"" stop=""" & slot(1).ToString("yyyyMMddHHmmss") & " +1300"">" & vbLf &
+                         "    <title>" & programme.GetAttribute("title") & "</title>" & vbLf & "    <desc>" & programme.GetAttribute("desc") & "</desc>" & vbLf & "  </programme>" & vbLf)
     End Function
 
-    ' EPGC.xml: each attribute on a line of its own, for today and the six days after.
+    ' EPGC.xml: each attribute on a line of its own.
     Function freeview() As String
+        Return guide(Function(channel) "<channel" & vbLf & "id=""" & channel.GetAttribute("id") & """>" & vbLf & "<display-name>" & channel.GetAttribute("freeview") & "</display-name>" & vbLf & "</channel>" & vbLf,
+                     Function(channel, programme, slot) "<programme" & vbLf & "start=""" & slot(0).ToString("yyyyMMddHHmm") & "00 +1300""" & vbLf & "stop=""" & slot(1).ToString("yyyyMMddHHmm") & "00 +1300""" & vbLf & "channel=""" & channel.GetAttribute("id") & """>" & vbLf &
+                         "<title>" & programme.GetAttribute("title") & "</title>" & vbLf & "<desc>" & programme.GetAttribute("desc") & "</desc>" & vbLf & "</programme>" & vbLf)
+    End Function
+
+    ' An XML guide: each channel's lines, then each channel's programmes for today and the six days after.
+    Function guide(ByVal channelLines As Func(Of XmlElement, String), ByVal programmeLines As Func(Of XmlElement, XmlElement, Date(), String)) As String
         Dim page As New StringBuilder("<?xml version=""1.0"" encoding=""utf-8""?>" & vbLf & "<tv>" & vbLf)
         For Each channel As XmlElement In listings.SelectNodes("/listings/channel")
-            page.Append("<channel" & vbLf & "id=""" & channel.GetAttribute("id") & """>" & vbLf & "<display-name>" & channel.GetAttribute("freeview") & "</display-name>" & vbLf & "</channel>" & vbLf)
+            page.Append(channelLines(channel))
         Next
         For Each channel As XmlElement In listings.SelectNodes("/listings/channel")
             For d As Integer = 0 To 6
                 For Each programme As XmlElement In channel.SelectNodes("programme")
-                    Dim slot As Date() = times(Date.Today.AddDays(d), programme)
-                    page.Append("<programme" & vbLf & "start=""" & slot(0).ToString("yyyyMMddHHmm") & "00 +1300""" & vbLf & "stop=""" & slot(1).ToString("yyyyMMddHHmm") & "00 +1300""" & vbLf & "channel=""" & channel.GetAttribute("id") & """>" & vbLf)
-                    page.Append("<title>" & programme.GetAttribute("title") & "</title>" & vbLf & "<desc>" & programme.GetAttribute("desc") & "</desc>" & vbLf & "</programme>" & vbLf)
+                    page.Append(programmeLines(channel, programme, times(Date.Today.AddDays(d), programme)))
                 Next
             Next
         Next
