@@ -27,7 +27,12 @@ if [ -z "$DISPLAY" ]; then
   Xvfb "$DISPLAY" -screen 0 1024x768x24 & pids="$pids $!"
 fi
 trap 'kill $pids 2>/dev/null' EXIT
-sleep 2
+# until the stand-in answers a request and the display is up
+for _ in $(seq 150); do
+  (exec 3<>"/dev/tcp/127.0.0.1/$PORT" && printf 'GET http://stand-in/ HTTP/1.0\r\n\r\n' >&3 && cat <&3 >/dev/null) 2>/dev/null &&
+    { [[ $pids != *" "* ]] || [ -e "/tmp/.X11-unix/X${DISPLAY#:}" ]; } && break
+  sleep 0.2
+done
 
 if [ "$1" = test ]; then
   mono "$(dotnet nuget locals global-packages --list | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" \
