@@ -33,7 +33,7 @@ Module StandInSite
             ElseIf name = "tvg-gridacross-base.cfm" Then
                 body = Encoding.UTF8.GetBytes(tclGrid(param(url, "d"), param(url, "h")))
             ElseIf name = "tvg-detail.cfm" Then
-                body = Encoding.UTF8.GetBytes(tclDetail(param(url, "ds"), param(url, "st"), param(url, "c")))
+                body = Encoding.UTF8.GetBytes(tclDetail(param(url, "st"), param(url, "c")))
             ElseIf name = "EPGC.xml" Then
                 body = Encoding.UTF8.GetBytes(freeview())
             ElseIf url.Host = "download.xmltv.co.nz" Then
@@ -95,7 +95,7 @@ Module StandInSite
     End Function
 
     ' A programme's detail page: its description on the 60th line.
-    Function tclDetail(ByVal dateText As String, ByVal startText As String, ByVal tclName As String) As String
+    Function tclDetail(ByVal startText As String, ByVal tclName As String) As String
         Dim page As New StringBuilder()
         For n As Integer = 1 To 59
             page.Append("<div class=""detail"">" & n & "</div>" & vbLf)
