@@ -875,7 +875,7 @@ Public Partial Class MainForm
                             If checkStr.EndsWith("pm") Then
                                 k = (Val(checkStr) + 1200)
                             Else
-                                k = (Val(checkStr))
+                                k = (Val(checkStr)) Mod 1200
                             End If
                             If k >= 2400 Then
                                 k = k - 1200

@@ -41,7 +41,7 @@ Public Class ConfigTests
     End Sub
 
     <Theory>
-    <InlineData("TCL", False, 8, "onmouseover=""return overlib('<b>Breakfast </b><br><b>TV1</b><br><b>06:00am-09:30am</b>');""")>
+    <InlineData("TCL", False, 9, "onmouseover=""return overlib('<b>Breakfast </b><br><b>TV1</b><br><b>06:00am-09:30am</b>');""")>
     <InlineData("XCN", False, 4, "<channel id=""FV-tv1"">")>
     <InlineData("Freeview", False, 4, "TV ONE")>
     <InlineData("Freeview", True, 1, "Local TV")>

@@ -25,10 +25,12 @@ Public Class GuideTests
         StartNow()
         Assert.Contains("Downloading TCL pages for " & Date.Today.ToString("dd/MM/yyyy") & "...Finished", Log())
         Assert.Contains("Downloading TCL pages for " & Date.Today.AddDays(1).ToString("dd/MM/yyyy") & "...Finished", Log())
-        Assert.Equal({Today & "0600 " & Today & "0930 Breakfast | ",
+        Assert.Equal({Today & "0030 " & Today & "0600 Late News | ",
+                      Today & "0600 " & Today & "0930 Breakfast | ",
                       Today & "0930 " & Today & "1200 Good Morning | ",
                       Today & "1200 " & Today & "1930 Midday Movie: The Hills | ",
-                      Today & "1930 " & Tomorrow & "0600 Fair Go | ",
+                      Today & "1930 " & Tomorrow & "0030 Fair Go | ",
+                      Tomorrow & "0030 " & Tomorrow & "0600 Late News | ",
                       Tomorrow & "0600 " & Tomorrow & "0930 Breakfast | ",
                       Tomorrow & "0930 " & Tomorrow & "1200 Good Morning | ",
                       Tomorrow & "1200 " & Tomorrow & "1930 Midday Movie: The Hills | "}, Programmes("01"))
@@ -53,7 +55,7 @@ Public Class GuideTests
         StartNow()
         Assert.Contains("Downloading TCL pages for " & day & "...Finished", Log())
         Assert.EndsWith("Finished processing...Closing", Log())
-        Assert.Equal(3, Programmes("01").Length)
+        Assert.Equal(4, Programmes("01").Length)
     End Sub
 
     <Fact>
