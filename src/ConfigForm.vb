@@ -179,10 +179,16 @@ Public Class ConfigForm
                 ' and 3 down, leaves thisOldChannel at 3, and resizes to (5, 2), which is 3
                 ' channels.
                 ReDim Preserve channelInfo(5, thisOldChannel - 1)
+                ' Held True while the fields are cleared, as itemSelected does, so that their change
+                ' handlers write nothing into a channel that shares the deleted one's name.
+                newItemSelected = True
                 Me.NameTextBox.Text = ""
                 Me.IconTextBox.Text = ""
                 Me.IDTextBox.Text = ""
                 Me.SearchTextBox.Text = ""
+                newItemSelected = False
+                currentSelectedChannel = ""
+                shortMessage("Needs Saving", 999)
                 ' This pushes the counter past the end so the outer loop stops after the first
                 ' matching name.
                 thisChannel = 999999
@@ -220,14 +226,14 @@ Public Class ConfigForm
         PrintLine(1, Chr(9) & "</config>")
         For thisChannel = 0 To Math.Round(channelInfo.Length / 6) - 1
             PrintLine(1, Chr(9) & "<channel>")
-            PrintLine(1, Chr(9) & Chr(9) & "<channel-name>" & channelInfo(0, thisChannel) & "</channel-name>")
+            PrintLine(1, Chr(9) & Chr(9) & "<channel-name>" & System.Security.SecurityElement.Escape(channelInfo(0, thisChannel)) & "</channel-name>")
             If channelInfo(1, thisChannel) = "use" Then
                 PrintLine(1, Chr(9) & Chr(9) & "<use />")
             End If
-            PrintLine(1, Chr(9) & Chr(9) & "<provider>" & channelInfo(2, thisChannel) & "</provider>")
-            PrintLine(1, Chr(9) & Chr(9) & "<search-string>" & channelInfo(3, thisChannel) & "</search-string>")
-            PrintLine(1, Chr(9) & Chr(9) & "<id>" & channelInfo(4, thisChannel) & "</id>")
-            PrintLine(1, Chr(9) & Chr(9) & "<icon>" & channelInfo(5, thisChannel) & "</icon>")
+            PrintLine(1, Chr(9) & Chr(9) & "<provider>" & System.Security.SecurityElement.Escape(channelInfo(2, thisChannel)) & "</provider>")
+            PrintLine(1, Chr(9) & Chr(9) & "<search-string>" & System.Security.SecurityElement.Escape(channelInfo(3, thisChannel)) & "</search-string>")
+            PrintLine(1, Chr(9) & Chr(9) & "<id>" & System.Security.SecurityElement.Escape(channelInfo(4, thisChannel)) & "</id>")
+            PrintLine(1, Chr(9) & Chr(9) & "<icon>" & System.Security.SecurityElement.Escape(channelInfo(5, thisChannel)) & "</icon>")
             PrintLine(1, Chr(9) & "</channel>")
         Next
         PrintLine(1, "</tv>")

@@ -84,7 +84,7 @@ Public Partial Class MainForm
                 IO.File.Delete(_STSnzXMLtmpFile)
             Catch ex As Exception
                 MsgBox("STSnzXML already running")
-                Me.Close()
+                Environment.Exit(0)
             End Try
         End If
 
@@ -154,7 +154,7 @@ Public Partial Class MainForm
             Me.LogDisplayListBox.Items.RemoveAt(0)
         Loop
         writeLogInfo("Welcome to STSnzXML version " & publicVars.STSversion)
-        writeLogInfo("Date: " & Date.FromOADate(Date.Now.ToOADate + 1).ToString("dd MMM yy") & " Time: " & Date.FromOADate(Date.Now.ToOADate + 1).ToString("HH:mm"))
+        writeLogInfo("Date: " & Date.FromOADate(Date.Now.ToOADate).ToString("dd MMM yy") & " Time: " & Date.FromOADate(Date.Now.ToOADate).ToString("HH:mm"))
     End Sub
 
     Private Sub writeLogInfo(ByVal dataIn As String)
@@ -541,7 +541,7 @@ Public Partial Class MainForm
             destinationStream.Flush()
 
         Catch ex As ApplicationException
-            MsgBox(ex.Message, CInt("An Error occured during decompression"))
+            MsgBox(ex.Message, , "An Error occured during decompression")
         Finally
             If sourceStream IsNot Nothing Then sourceStream.Close()
             If decompressionStream IsNot Nothing Then decompressionStream.Close()
@@ -817,10 +817,10 @@ Public Partial Class MainForm
             PrintLine(1, "<tv generator-info-name=""STSnzXML"">")
             For i = 0 To CInt(channelInfo.Length / 6) - 1
                 If channelInfo(1, i) = "use" Then
-                    PrintLine(1, "  " & "<channel id=""" & channelInfo(4, i) & """>")
-                    PrintLine(1, "    " & "<display-name>" & channelInfo(0, i) & "</display-name>")
+                    PrintLine(1, "  " & "<channel id=""" & System.Security.SecurityElement.Escape(channelInfo(4, i)) & """>")
+                    PrintLine(1, "    " & "<display-name>" & System.Security.SecurityElement.Escape(channelInfo(0, i)) & "</display-name>")
                     If channelInfo(5, i) <> "" Then
-                        PrintLine(1, "    " & "<icon src=""" & channelInfo(5, i) & """ />")
+                        PrintLine(1, "    " & "<icon src=""" & System.Security.SecurityElement.Escape(channelInfo(5, i)) & """ />")
                     End If
                     PrintLine(1, "  " & "</channel>")
                 End If
@@ -1021,7 +1021,7 @@ Public Partial Class MainForm
             If _dp(i).Contains(checkStr) Then
                 'found the channel id - get the data
                 _thisOutputData(0, _dataCount) = _dp(i + 1).Replace("<title>", "").Replace("</title>", "").Trim()
-                _thisOutputData(1, _dataCount) = _dp(i - 2).Replace("start=""", "").Replace("00 +1300""", "").Trim()
+                _thisOutputData(1, _dataCount) = _dp(i - 2).Replace("start=""", "").Replace("00 +1300""", "").Replace("00 +1200""", "").Trim()
                 _thisOutputData(2, _dataCount) = _dp(i + 2).Replace("<desc>", "").Replace("</desc>", "").Trim()
                 _dataCount = _dataCount + 1
             End If
@@ -1131,6 +1131,7 @@ Public Partial Class MainForm
                     _task = _passVars(1, i)
                     _data1 = _passVars(2, i)
                     _data2 = _passVars(3, i)
+                    _passVars(0, i) = Nothing
                 End If
             Next i
         End If

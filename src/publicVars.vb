@@ -154,9 +154,13 @@ Module publicVars
             End If
         End Try
         ' A page with no line break at all is kept as one line, but only when it is over 2000
-        ' chars. Shorter ones yield no lines.
+        ' chars. Shorter ones yield no lines. After other lines, text past the last break is the
+        ' last line.
         If (didPageDownload And webpageLineCount = 0 And Microsoft.VisualBasic.Len(Bulk) > 2000) Then
             downloadURLpageData(0) = Bulk
+            webpageLineCount = webpageLineCount + 1
+        ElseIf (didPageDownload And webpageLineCount > 0 And Microsoft.VisualBasic.LTrim(Bulk) <> "") Then
+            downloadURLpageData(webpageLineCount) = Microsoft.VisualBasic.LTrim(Bulk)
             webpageLineCount = webpageLineCount + 1
         End If
         downloadURLpageData(webpageLineCount) = "<--Stop-->"

@@ -14,11 +14,12 @@ Public Class ConfigTests
                 config.NameTextBox.Text = "TV2 HD"
                 config.SearchTextBox.Text = "FV-tv2"
                 config.IDTextBox.Text = "22"
-                config.IconTextBox.Text = "tv2.png"
+                config.IconTextBox.Text = "tv2&hd.png"
                 config.SourceComboBox.SelectedIndex = 2
                 seen.Add(config.ShortMessageLabel.Text)
                 Click(config.ChannelsAvailableListBox, "TV2 HD", True)
                 seen.Add(String.Join(",", config.ChannelsSelectedListBox.Items.Cast(Of String)()))
+                config.NewButton.PerformClick()
                 config.NewButton.PerformClick()
                 Click(config.ChannelsAvailableListBox, "New")
                 seen.Add(config.IDTextBox.Text)
@@ -28,14 +29,17 @@ Public Class ConfigTests
                 config.SaveButton.PerformClick()
                 seen.Add(config.ShortMessageLabel.Text)
             End Sub)
+        ' Settings that don't load show a message box, which would wait for a click.
+        OnDialog(Of Form)(Function(box) box.GetType().Name = "MessageBoxForm", Sub(box) seen.Add(box.Text))
         Form.ConfigButton.PerformClick()
-        Assert.Equal({"TV2|TV2|02|TCL", "Needs Saving", "TV1,TV2 HD", "99", "0", "Saved"}, seen)
+        Assert.Equal({"TV2|TV2|02|TCL", "Needs Saving", "TV1,TV2 HD", "99", "1", "Saved"}, seen)
         Assert.Equal(old, File.ReadAllText(Path.Combine(ExeFolder, "STSconfig.bak")))
         Dim saved As New XmlDocument
         saved.Load(_configFile)
         Assert.Equal("3", saved.SelectSingleNode("/tv/config/defaultDays").InnerText)
-        Assert.Equal({"TV1|TCL|TV1|01|", "TV2 HD|XCN|FV-tv2|22|tv2.png"},
+        Assert.Equal({"TV1|TCL|TV1|01|", "TV2 HD|XCN|FV-tv2|22|tv2&hd.png"},
                      saved.SelectNodes("/tv/channel[use]").Cast(Of XmlElement)().Select(Function(c) String.Join("|", {"channel-name", "provider", "search-string", "id", "icon"}.Select(Function(field) c(field).InnerText))))
+        Assert.Equal("New|New|99", String.Join("|", {"channel-name", "search-string", "id"}.Select(Function(field) saved.SelectSingleNode("/tv/channel[not(use)]")(field).InnerText)))
         WaitFor(Function() _messagesCurrent >= _messagesProcessed)
         Assert.Contains("Channel to process: TV2 HD", Log())
     End Sub

@@ -14,6 +14,10 @@ Public Class GuideTests
         Assert.False(Form.CountdownTimer2.Enabled)
         WaitForRun()
         Assert.Equal(2, Form.LogDisplayListBox.Items.Cast(Of String)().Count(Function(line) line = "Finished processing...Closing"))
+        ' Runs go on past the 101 message slots.
+        Do While _messagesProcessed <= 101
+            StartNow()
+        Loop
         Form.CountdownTimer2.Interval = 10
         WaitFor(Function() Form.IsDisposed)
         Assert.False(File.Exists(Path.Combine(Temp, "STSnzXML.tmp")))
@@ -86,20 +90,20 @@ Public Class GuideTests
         Assert.Equal(Today & "0800 " & Today & "1130 Kidzone | Children's programmes.", Programmes("06")(0))
 
         File.WriteAllText("EPGC_s.xml", "<tv>" & vbLf & "<channel" & vbLf & "id=""9"">" & vbLf & "<display-name>Local TV</display-name>" & vbLf & "</channel>" & vbLf &
-            String.Join("", {"08", "09", "10"}.Select(Function(hour) "<programme" & vbLf & "start=""20260101" & hour & "0000 +1300""" & vbLf & "stop=""x""" & vbLf & "channel=""9"">" & vbLf & "<title>Local " & hour & "</title>" & vbLf & "<desc>At " & hour & "</desc>" & vbLf & "</programme>" & vbLf)) & "</tv>" & vbLf)
+            String.Join("", {"08", "09", "10"}.Select(Function(hour) "<programme" & vbLf & "start=""20260601" & hour & "0000 +1200""" & vbLf & "stop=""x""" & vbLf & "channel=""9"">" & vbLf & "<title>Local " & hour & "</title>" & vbLf & "<desc>At " & hour & "</desc>" & vbLf & "</programme>" & vbLf)) & "</tv>" & vbLf)
         Start(Settings(1, False, "Local|Freeview|Local TV|09|"))
         StartNow()
-        Assert.Equal({"202601010800 202601010900 Local 08 | At 08", "202601010900 202601011000 Local 09 | At 09"}, Programmes("09"))
+        Assert.Equal({"202606010800 202606010900 Local 08 | At 08", "202606010900 202606011000 Local 09 | At 09"}, Programmes("09"))
         Assert.True(File.Exists("EPGC.xml") And Not File.Exists("EPGC_s.xml"))
     End Sub
 
     <Fact>
     Public Sub J13_TvGuideXml()
-        Start(Settings(1, True, "TV1|TCL|TV1|01|http://icons.example/tv1.png", "TV2|XCN|FV-tv2|02|", "TVNZ7|TCL|TVNZ 7|07|"))
+        Start(Settings(1, True, "TV1|TCL|TV1|01|http://icons.example/tv1.png?s=1&amp;d=1", "TV2|XCN|FV-tv2|02|", "TVNZ7|TCL|TVNZ 7|07|"))
         StartNow()
         Dim guide As New XmlDocument With {.XmlResolver = Nothing}
         guide.Load("TVGuide.xml")
-        Assert.Equal({"01 TV1 http://icons.example/tv1.png", "02 TV2 ", "07 TVNZ7 "},
+        Assert.Equal({"01 TV1 http://icons.example/tv1.png?s=1&d=1", "02 TV2 ", "07 TVNZ7 "},
                      guide.SelectNodes("/tv/channel").Cast(Of XmlElement)().Select(Function(c) c.GetAttribute("id") & " " & c("display-name").InnerText & " " & If(c("icon") Is Nothing, "", c("icon").GetAttribute("src"))))
         Assert.Equal({Today & "0700 " & Today & "1100 Cartoons | Morning cartoons.",
                       Today & "1100 " & Today & "1500 Home and Away | Soap double.",

@@ -89,8 +89,8 @@ Public MustInherit Class ProgramTest
     Protected Shared Sub OnDialog(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal act As Action(Of T))
         Dim poll As New Timer With {.Interval = 20}
         AddHandler poll.Tick, Sub()
-                                  Dim dialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                                  If dialog Is Nothing OrElse Not ready(dialog) Then Return
+                                  Dim dialog As T = Application.OpenForms.OfType(Of T)().FirstOrDefault(ready)
+                                  If dialog Is Nothing Then Return
                                   poll.Stop()
                                   act(dialog)
                                   dialog.Close()
