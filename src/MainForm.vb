@@ -154,7 +154,7 @@ Public Partial Class MainForm
             Me.LogDisplayListBox.Items.RemoveAt(0)
         Loop
         writeLogInfo("Welcome to STSnzXML version " & publicVars.STSversion)
-        writeLogInfo("Date: " & Date.FromOADate(Date.Now.ToOADate).ToString("dd MMM yy") & " Time: " & Date.FromOADate(Date.Now.ToOADate).ToString("HH:mm"))
+        writeLogInfo("Date: " & Date.Now.ToString("dd MMM yy") & " Time: " & Date.Now.ToString("HH:mm"))
     End Sub
 
     Private Sub writeLogInfo(ByVal dataIn As String)
