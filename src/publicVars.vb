@@ -71,7 +71,7 @@ Module publicVars
 
         webpageLineCount = 0
         ReDim downloadURLpageData(100000)
-        Dim oneLine, Bulk, splitString As String
+        Dim lineBreak, Bulk, splitString As String
         Bulk = ""
 
         Dim myWebRequest As System.Net.WebRequest
@@ -99,21 +99,18 @@ Module publicVars
                 Bulk = ""
                 While (bytesRead > 0)
                     Dim u As Integer
-                    Dim oneLine2 As String = New [String](b, 0, bytesRead)
                     ' Text after the last line break stays in Bulk, so a line cut across two reads
                     ' is joined on the next pass.
-                    For u = 0 To Microsoft.VisualBasic.Len(oneLine2) - 1
-                        Bulk = Bulk & b(u)
-                    Next
+                    Bulk = Bulk & New [String](b, 0, bytesRead)
 
                     ' The break is chosen on each pass: CRLF if Bulk holds one, else LF. u is the
                     ' extra char to skip. For "ab" & vbCrLf & "cd" the line is "ab", and Bulk
                     ' keeps 6 - 3 - 1 = 2 chars, "cd".
                     If (InStr(Bulk, vbCrLf) > 0) Then
-                        oneLine = vbCrLf
+                        lineBreak = vbCrLf
                         u = 1
                     Else
-                        oneLine = vbLf
+                        lineBreak = vbLf
                         u = 0
                     End If
 
@@ -124,13 +121,13 @@ Module publicVars
                         Bulk = Microsoft.VisualBasic.Left(Bulk, InStr(Bulk, vbTab) - 1) & " " & Microsoft.VisualBasic.Right(Bulk, Microsoft.VisualBasic.Len(Bulk) - InStr(Bulk, vbTab))
                     Loop
 
-                    Do While InStr(Bulk, oneLine) > 0
+                    Do While InStr(Bulk, lineBreak) > 0
                         Do While Microsoft.VisualBasic.Left(Bulk, 1) = " " ''Loop for all the spaces
                             Bulk = Microsoft.VisualBasic.Right(Bulk, Microsoft.VisualBasic.Len(Bulk) - 1)
                         Loop
 
-                        splitString = Microsoft.VisualBasic.Left(Bulk, InStr(Bulk, oneLine) - 1)
-                        Bulk = Microsoft.VisualBasic.Right(Bulk, Microsoft.VisualBasic.Len(Bulk) - InStr(Bulk, oneLine) - u)
+                        splitString = Microsoft.VisualBasic.Left(Bulk, InStr(Bulk, lineBreak) - 1)
+                        Bulk = Microsoft.VisualBasic.Right(Bulk, Microsoft.VisualBasic.Len(Bulk) - InStr(Bulk, lineBreak) - u)
 
                         ' Blank lines are dropped, so line indexes count only non-blank lines.
                         If splitString <> "" Then
@@ -178,8 +175,6 @@ Module publicVars
         If System.IO.File.Exists(fileName) Then System.IO.File.Delete(fileName)
         If Not System.IO.File.Exists(fileName) Then
             Dim bytesRead As Integer
-            Dim oneLine2, TMP As String
-            Dim k As Integer
 
             Dim myWebRequest As System.Net.WebRequest
             Dim myWebResponse As System.Net.WebResponse = Nothing
@@ -208,12 +203,7 @@ Module publicVars
                 bytesRead = myStreamReader.Read(b, 0, 1024)
 
                 While (bytesRead > 0)
-                    oneLine2 = New [String](b, 0, bytesRead)
-                    TMP = ""
-                    For k = 0 To Microsoft.VisualBasic.Len(oneLine2) - 1
-                        TMP = TMP & b(k)
-                    Next
-                    fileOut.Write(TMP)
+                    fileOut.Write(New [String](b, 0, bytesRead))
 
                     bytesRead = myStreamReader.Read(b, 0, 1024)
                 End While
