@@ -38,8 +38,8 @@ Public Class ViewCodeForm
 
     End Sub
 
-    Private Sub doDownload_XMLTV_CO_NZ(ByVal b As Boolean)
-        If b = True Then
+    Private Sub doDownload_XMLTV_CO_NZ(ByVal startUp As Boolean)
+        If startUp = True Then
             'ok now load and execute the stuff we want at start up
             InstructionsLabel.Text = "Instructions: The search string is in between the quotes"
 
@@ -59,9 +59,9 @@ Public Class ViewCodeForm
     End Sub
 
     Private Sub freeview()
-        Dim x As Integer
+        Dim lineCount As Integer
         Dim myURL As String = "http://epg-download.example/EPGC.xml"
-        x = 0
+        lineCount = 0
         ' A local copy is read instead of downloading. EPGC_s.xml wins when both files exist.
         If System.IO.File.Exists("EPGC.xml") = True Or System.IO.File.Exists("EPGC_s.xml") = True Then
 
@@ -73,22 +73,22 @@ Public Class ViewCodeForm
             FileOpen(4, myURL, OpenMode.Input)
 
             While Not EOF(4)
-                downloadURLpageData(x) = LineInput(4)
-                x = x + 1
+                downloadURLpageData(lineCount) = LineInput(4)
+                lineCount = lineCount + 1
             End While
-            downloadURLpageData(x) = "<--Stop-->"
+            downloadURLpageData(lineCount) = "<--Stop-->"
             FileClose(4)
         Else
             'download the file
             downloadPage(myURL)
-            x = webpageLineCount
+            lineCount = webpageLineCount
         End If
 
             displayHTMLListBox.Items.RemoveAt(0)
 
-            ' In both branches x is the index of the end marker, so the loop covers every line
+            ' In both branches lineCount is the index of the end marker, so the loop covers every line
             ' plus the marker, which never matches.
-            For i As Integer = 0 To x
+            For i As Integer = 0 To lineCount
                 If downloadURLpageData(i).Contains("<display-name>") Then
                     displayHTMLListBox.Items.Add(downloadURLpageData(i).Replace("<display-name>", "").Replace("</display-name>", "").Trim)
                 End If
@@ -96,8 +96,8 @@ Public Class ViewCodeForm
 
     End Sub
 
-    Private Sub doTCL(ByVal b As Boolean)
-        If b = True Then
+    Private Sub doTCL(ByVal startUp As Boolean)
+        If startUp = True Then
             'ok now load and execute the stuff we want at start up
             InstructionsLabel.Text = "Instructions: The search string you are looking for is between the second set of <b> && </b>"
         Else
