@@ -163,10 +163,10 @@ Public Partial Class MainForm
 
     Private Sub overWriteLogInfo(ByVal dataToReplace As String, ByVal dataIn As String)
         'e.g. "Processing " & publicVars.channelInfo(0, i) & "...", "Processing " & publicVars.channelInfo(0, i) & "...Done")
-        Dim _tempVar As Integer = Me.LogDisplayListBox.Items.IndexOf(dataToReplace)
-        If _tempVar > -1 Then
-            Me.LogDisplayListBox.Items.RemoveAt(_tempVar)
-            Me.LogDisplayListBox.Items.Insert(_tempVar, dataIn)
+        Dim _index As Integer = Me.LogDisplayListBox.Items.IndexOf(dataToReplace)
+        If _index > -1 Then
+            Me.LogDisplayListBox.Items.RemoveAt(_index)
+            Me.LogDisplayListBox.Items.Insert(_index, dataIn)
         End If
     End Sub
     Private Sub startProcessing()
@@ -181,41 +181,41 @@ Public Partial Class MainForm
     End Sub
 
     Private Sub downloadTCLpages()
-        Dim _dateStr1 As String
-        Dim _dateStr2 As String
-        Dim _testVar As Boolean
+        Dim _urlDate As String
+        Dim _displayDate As String
+        Dim _alreadyDownloaded As Boolean
         Dim j As Integer
         Dim _singleDownload As Boolean
         Dim _URL As String
         _singleDownload = True
         For i = 0 To noOfDays - 1
-            _testVar = False
-            _dateStr1 = Date.FromOADate(Date.Now.ToOADate + i).ToString("yyyy-MM-dd")
-            _dateStr2 = Date.FromOADate(Date.Now.ToOADate + i).ToString("dd/MM/yyyy")
-            _URL = "http://www.telstraclear.co.nz/residential/inhome/homemedia/tvg-gridacross-base.cfm?c=all&f=12&v=ga&d=" & _dateStr1 & "&h="
+            _alreadyDownloaded = False
+            _urlDate = Date.FromOADate(Date.Now.ToOADate + i).ToString("yyyy-MM-dd")
+            _displayDate = Date.FromOADate(Date.Now.ToOADate + i).ToString("dd/MM/yyyy")
+            _URL = "http://www.telstraclear.co.nz/residential/inhome/homemedia/tvg-gridacross-base.cfm?c=all&f=12&v=ga&d=" & _urlDate & "&h="
             For j = 0 To 50
                 If _dpi(0, j) = _URL Then
-                    _testVar = True
+                    _alreadyDownloaded = True
                 End If
             Next
 
-            If _testVar = False Then
-                createTaskToPass("1", "Downloading TCL pages for " & _dateStr2 & "...", "")
+            If _alreadyDownloaded = False Then
+                createTaskToPass("1", "Downloading TCL pages for " & _displayDate & "...", "")
             End If
         Next
 
         For i = 0 To noOfDays - 1
-            _testVar = False
-            _dateStr1 = Date.FromOADate(Date.Now.ToOADate + i).ToString("yyyy-MM-dd")
-            _dateStr2 = Date.FromOADate(Date.Now.ToOADate + i).ToString("dd/MM/yyyy")
-            _URL = "http://www.telstraclear.co.nz/residential/inhome/homemedia/tvg-gridacross-base.cfm?c=all&f=12&v=ga&d=" & _dateStr1 & "&h="
+            _alreadyDownloaded = False
+            _urlDate = Date.FromOADate(Date.Now.ToOADate + i).ToString("yyyy-MM-dd")
+            _displayDate = Date.FromOADate(Date.Now.ToOADate + i).ToString("dd/MM/yyyy")
+            _URL = "http://www.telstraclear.co.nz/residential/inhome/homemedia/tvg-gridacross-base.cfm?c=all&f=12&v=ga&d=" & _urlDate & "&h="
             For j = 0 To 50
                 If _dpi(0, j) = _URL Then
-                    _testVar = True
+                    _alreadyDownloaded = True
                 End If
             Next
 
-            If _testVar = False Then
+            If _alreadyDownloaded = False Then
                 _dpi(0, _dpicount) = _URL
                 _dpi(1, _dpicount) = CStr(_dpcount)
 
@@ -225,7 +225,7 @@ Public Partial Class MainForm
                     integrateTCLdata()
                 End If
                 If downloadURLpageData(0) = "<--Stop-->" Then
-                    failedToDownloadTCL(_dateStr1 & " - 0", _dateStr2)
+                    failedToDownloadTCL(_urlDate & " - 0", _displayDate)
                     _singleDownload = False
                 End If
                 'download second part of page
@@ -235,10 +235,10 @@ Public Partial Class MainForm
                 End If
                 If downloadURLpageData(0) = "<--Stop-->" Then
                     If _singleDownload Then
-                        failedToDownloadTCL(_dateStr1 & " - 12", _dateStr2)
+                        failedToDownloadTCL(_urlDate & " - 12", _displayDate)
                     End If
                 Else
-                    createTaskToPass("2", "Downloading TCL pages for " & _dateStr2 & "...", "Downloading TCL pages for " & _dateStr2 & "...Finished")
+                    createTaskToPass("2", "Downloading TCL pages for " & _displayDate & "...", "Downloading TCL pages for " & _displayDate & "...Finished")
                 End If
                 _dpi(2, _dpicount) = CStr(_dpcount - 1)
                 _dpicount = _dpicount + 1
@@ -246,12 +246,12 @@ Public Partial Class MainForm
         Next
     End Sub
 
-    Private Sub failedToDownloadTCL(ByVal dateStr1 As String, ByVal dateStr2 As String)
-        createTaskToPass("2", "Downloading TCL pages for " & dateStr2 & "...", "Downloading TCL pages for " & dateStr2 & "...FAILED")
+    Private Sub failedToDownloadTCL(ByVal pageDate As String, ByVal displayDate As String)
+        createTaskToPass("2", "Downloading TCL pages for " & displayDate & "...", "Downloading TCL pages for " & displayDate & "...FAILED")
 
         If _writeFlags Then
             FileOpen(2, "notDownloaded.txt", OpenMode.Append)
-            PrintLine(2, "TCL for " & dateStr1)
+            PrintLine(2, "TCL for " & pageDate)
             FileClose(2)
         End If
     End Sub
@@ -280,38 +280,38 @@ Public Partial Class MainForm
         'XCN is stored locally and downloaded directly from XCN site
         'this is because the TCL data has channel names that each day show in a different case
         'it means that generally XCN guide is processed for this program rather than TCL but its still in there if required.
-        Dim _testVar As Boolean
-        _testVar = False
+        Dim _alreadyDownloaded As Boolean
+        _alreadyDownloaded = False
         Dim i As Integer
         Dim arraySize As Integer
-        Dim a As String
+        Dim pageLine As String
         Dim _URL As String
         arraySize = _dp.Length - 1
         _URL = "http://download.xmltv.co.nz/?archive=none&icons=large&links=xmltv&provider=freeview&channels=FV-tv3plus1,FV-tvcentral,TC-RNZ2,TC-TV1A,TC-TV2A,TC-TV4,TC-WSK3,YH-1-59,YH-1-60"
         For j = 0 To 50
             If _dpi(0, j) = _URL Then
-                _testVar = True
+                _alreadyDownloaded = True
             End If
         Next
 
-        If _testVar = False Then
+        If _alreadyDownloaded = False Then
             _dpi(0, _dpicount) = _URL
             _dpi(1, _dpicount) = CStr(_dpcount)
             'download first part of page
             createTaskToPass("1", "Downloading XCN pages...", "")
             downloadPage(_URL)
             For i = 0 To downloadURLpageData.Length - 1
-                a = downloadURLpageData(i)
-                If a = "<--Stop-->" Then
+                pageLine = downloadURLpageData(i)
+                If pageLine = "<--Stop-->" Then
                     'xcn site has had an error
                     i = downloadURLpageData.Length - 1
                 End If
-                If InStr(a, "<programme channel=") > 0 Or InStr(a, "</programme>") > 0 Or InStr(a, "<title>") > 0 Or InStr(a, "<desc>") > 0 Then
+                If InStr(pageLine, "<programme channel=") > 0 Or InStr(pageLine, "</programme>") > 0 Or InStr(pageLine, "<title>") > 0 Or InStr(pageLine, "<desc>") > 0 Then
                     If _dpcount + 10 > arraySize Then
                         ReDim Preserve _dp(arraySize + 1000)
                         arraySize = arraySize + 1000
                     End If
-                    _dp(_dpcount) = a
+                    _dp(_dpcount) = pageLine
                     _dpcount = _dpcount + 1
                 End If
             Next
@@ -322,8 +322,6 @@ Public Partial Class MainForm
     End Sub
 
     Private Sub downloadFreeviewPages()
-        Dim _testVar As Boolean
-        _testVar = False
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
@@ -426,11 +424,11 @@ Public Partial Class MainForm
 
     Private Sub doUpdate()
 
-        Dim splitDataTemp As Integer
+        Dim _decompressedSize As Integer
         Dim _complete As Boolean
         Dim _tempFileName As String
         Dim dataLine As String
-        Dim _tempFileName2 As String
+        Dim _finalFileName As String
         Dim i As Integer
         Dim _fileSize As Integer
         Dim _URL As String
@@ -443,8 +441,8 @@ Public Partial Class MainForm
                 'get size
                 _fileSize = Val(dataLine.Substring(1, InStr(dataLine, "|") - 2).Replace(",", ""))
                 dataLine = dataLine.Remove(0, InStr(dataLine, "|"))
-                'get size of final decrypted file
-                splitDataTemp = Val(dataLine.Substring(0, InStr(dataLine, "|") - 1).Replace(",", ""))
+                'get size of final decompressed file
+                _decompressedSize = Val(dataLine.Substring(0, InStr(dataLine, "|") - 1).Replace(",", ""))
                 dataLine = dataLine.Remove(0, InStr(dataLine, "|"))
                 'get url
                 _URL = dataLine.Substring(0, InStr(dataLine, "|") - 1).Replace(",", "")
@@ -455,15 +453,15 @@ Public Partial Class MainForm
                 dataLine = dataLine.Remove(0, InStr(dataLine, "|"))
                 'get final destination file name
 
-                _tempFileName2 = Environment.GetEnvironmentVariable("temp") & "\" & dataLine
+                _finalFileName = Environment.GetEnvironmentVariable("temp") & "\" & dataLine
                 'download file and decompress it
                 downloadBinaryPage(_URL, _tempFileName, _fileSize)
                 If downloadSuccessful Then
-                    Call DecompressFile(_tempFileName, _tempFileName2)
+                    Call DecompressFile(_tempFileName, _finalFileName)
                     'decompress file
                     'check size
                     IO.File.Delete(_tempFileName)
-                    If GetFileSize(_tempFileName2) <> splitDataTemp Then
+                    If GetFileSize(_finalFileName) <> _decompressedSize Then
                         _complete = False
                     End If
 
@@ -640,12 +638,12 @@ Public Partial Class MainForm
 
     Private Sub readConfig()
         Dim _configInfo As XmlNodeList
-        Dim _tempVar As String
-        Dim _searchVar As Integer
+        Dim _problems As String
+        Dim _channel As Integer
         Dim _j As Integer
-        Dim _tempVar3 As String
-        _tempVar3 = ""
-        _searchVar = 0
+        Dim _problem As String
+        _problem = ""
+        _channel = 0
 
         'work out which config file to download from site
         Dim _downLoadConfigFrom As String
@@ -687,42 +685,42 @@ Public Partial Class MainForm
         End If
         _configInfo = thisXmlConfig.GetElementsByTagName("channel")
         ReDim channelInfo(5, _configInfo.Count() - 1)
-        For _searchVar = 0 To _configInfo.Count - 1
-            For _j = 0 To _configInfo(_searchVar).ChildNodes.Count - 1
-                If _configInfo(_searchVar).ChildNodes.Item(_j).Name = "channel-name" Then
-                    channelInfo(0, _searchVar) = _configInfo(_searchVar).ChildNodes.Item(_j).InnerText
+        For _channel = 0 To _configInfo.Count - 1
+            For _j = 0 To _configInfo(_channel).ChildNodes.Count - 1
+                If _configInfo(_channel).ChildNodes.Item(_j).Name = "channel-name" Then
+                    channelInfo(0, _channel) = _configInfo(_channel).ChildNodes.Item(_j).InnerText
                 End If
-                If _configInfo(_searchVar).ChildNodes.Item(_j).Name = "use" Then
-                    channelInfo(1, _searchVar) = "use"
+                If _configInfo(_channel).ChildNodes.Item(_j).Name = "use" Then
+                    channelInfo(1, _channel) = "use"
                     shallIshowConfig = False
-                    _downLoadConfigFrom = _downLoadConfigFrom & "&" & channelInfo(0, _searchVar)
+                    _downLoadConfigFrom = _downLoadConfigFrom & "&" & channelInfo(0, _channel)
                 End If
-                If _configInfo(_searchVar).ChildNodes.Item(_j).Name = "provider" Then
-                    channelInfo(2, _searchVar) = _configInfo(_searchVar).ChildNodes.Item(_j).InnerText
+                If _configInfo(_channel).ChildNodes.Item(_j).Name = "provider" Then
+                    channelInfo(2, _channel) = _configInfo(_channel).ChildNodes.Item(_j).InnerText
                 End If
-                If _configInfo(_searchVar).ChildNodes.Item(_j).Name = "search-string" Then
-                    channelInfo(3, _searchVar) = _configInfo(_searchVar).ChildNodes.Item(_j).InnerText
+                If _configInfo(_channel).ChildNodes.Item(_j).Name = "search-string" Then
+                    channelInfo(3, _channel) = _configInfo(_channel).ChildNodes.Item(_j).InnerText
                 End If
-                If _configInfo(_searchVar).ChildNodes.Item(_j).Name = "id" Then
-                    channelInfo(4, _searchVar) = _configInfo(_searchVar).ChildNodes.Item(_j).InnerText
+                If _configInfo(_channel).ChildNodes.Item(_j).Name = "id" Then
+                    channelInfo(4, _channel) = _configInfo(_channel).ChildNodes.Item(_j).InnerText
                 End If
-                If _configInfo(_searchVar).ChildNodes.Item(_j).Name = "icon" Then
-                    channelInfo(5, _searchVar) = _configInfo(_searchVar).ChildNodes.Item(_j).InnerText
+                If _configInfo(_channel).ChildNodes.Item(_j).Name = "icon" Then
+                    channelInfo(5, _channel) = _configInfo(_channel).ChildNodes.Item(_j).InnerText
                 End If
             Next
-            If channelInfo(2, _searchVar) = Nothing Then
-                channelInfo(2, _searchVar) = "TCL"
+            If channelInfo(2, _channel) = Nothing Then
+                channelInfo(2, _channel) = "TCL"
             End If
 
         Next
-        _tempVar = checkForDuplicates()
-        If _tempVar <> "" Then
+        _problems = checkForDuplicates()
+        If _problems <> "" Then
             writeLogInfo("")
             writeLogInfo("========================================================================")
-            Do Until InStr(_tempVar, "||") = 0
-                _tempVar3 = Mid(_tempVar, 1, InStr(_tempVar, "||") - 1)
-                _tempVar = Mid(_tempVar, _tempVar3.Length + 4, 1000)
-                writeLogInfo(_tempVar3)
+            Do Until InStr(_problems, "||") = 0
+                _problem = Mid(_problems, 1, InStr(_problems, "||") - 1)
+                _problems = Mid(_problems, _problem.Length + 4, 1000)
+                writeLogInfo(_problem)
             Loop
             writeLogInfo("========================================================================")
             writeLogInfo("")
@@ -828,10 +826,8 @@ Public Partial Class MainForm
             createTaskToPass("2", "Writing start of TVGuide.xml...", "Writing start of TVGuide.xml...Done")
 
             createTaskToPass("1", "Writing TVGuide.xml content...", "")
-            Dim _reuse As String
-            _reuse = ""
             For i = 0 To _outputDataCount - 1
-                PrintLine(1, "  " & "<programme start=""" & _outputData(2, i) & """ stop=""" & _outputData(3, i) & """ channel=""" & _outputData(0, i) & """" & _reuse & ">")
+                PrintLine(1, "  " & "<programme start=""" & _outputData(2, i) & """ stop=""" & _outputData(3, i) & """ channel=""" & _outputData(0, i) & """>")
                 PrintLine(1, "    " & "<title lang=""en"">" & replaceNaughtyCharacters(_outputData(1, i)) & "</title>")
                 PrintLine(1, "    " & "<desc lang=""en"">" & replaceNaughtyCharacters(_outputData(4, i)) & "</desc>")
                 PrintLine(1, "  " & "</programme>")
@@ -853,7 +849,7 @@ Public Partial Class MainForm
         Dim i As Integer
         Dim j As Integer
         Dim checkStr As String
-        Dim _pageNo As String
+        Dim _descriptionURL As String
         Dim k As Integer
         Dim _dataCount As Integer
         ReDim _thisOutputData(2, 100)
@@ -901,8 +897,8 @@ Public Partial Class MainForm
 
                             If shallIdownloadTCLDescriptions Then
                                 checkStr = Mid(_dp(j + 1), 24, InStr(_dp(j + 1), "','info'") - 24)
-                                _pageNo = "http://www.telstraclear.co.nz/residential/inhome/homemedia/" & checkStr
-                                downloadPage(_pageNo)
+                                _descriptionURL = "http://www.telstraclear.co.nz/residential/inhome/homemedia/" & checkStr
+                                downloadPage(_descriptionURL)
                                 _thisOutputData(2, _dataCount) = replaceNaughtyCharacters(downloadURLpageData(59).Replace("<br>", ""))
                             Else
                                 _thisOutputData(2, _dataCount) = ""
@@ -952,10 +948,10 @@ Public Partial Class MainForm
                 If _dpi(0, i).StartsWith("http://download.xmltv.co.nz/?archive=none&icons=large&links=xmltv&provider=freeview&channels") Then
                     For j = CInt(_dpi(1, i)) To _dpi(2, i) - 1
                         If _dp(j).StartsWith("<programme channel=""" & searchStr & """") And _dp(j + 1).StartsWith("<title>") Then
-                            _thisOutputData(0, _dataCount) = replaceNaughtyCharacters((Mid(_dp(j + 1), 8, _dp(j + 1).Length - 15)))
+                            _thisOutputData(0, _dataCount) = replaceNaughtyCharacters(Mid(_dp(j + 1), 8, _dp(j + 1).Length - 15))
                             _thisOutputData(1, _dataCount) = Mid(_dp(j), InStr(_dp(j), "start=") + 7, 12)
                             If _dp(j + 2).StartsWith("<desc>") Then
-                                _thisOutputData(2, _dataCount) = replaceNaughtyCharacters((Mid(_dp(j + 2), 7, _dp(j + 2).Length - 13)))
+                                _thisOutputData(2, _dataCount) = replaceNaughtyCharacters(Mid(_dp(j + 2), 7, _dp(j + 2).Length - 13))
                             Else
                                 _thisOutputData(2, _dataCount) = ""
                             End If
